@@ -33,7 +33,7 @@ Namespace Radio
         End Function
 
         Public Sub WriteMenu(item As MenuItemDefinition, value As String)
-            If item.Access <> MenuAccessType.WriteOnly Then
+            If item.Access <> MenuAccess.ReadWrite Then
                 Throw New InvalidOperationException(
                     $"Menu {item.Number} {item.Name} is {item.Access} and cannot be written.")
             End If

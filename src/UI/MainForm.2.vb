@@ -102,7 +102,7 @@ Namespace UI
             ' Definition errors are collected and logged, and loading carries on with the
             ' definitions that did load.
             _definitions = RadioDefinition.LoadAll(Path.Combine(AppContext.BaseDirectory, "RadioDefinitions"), errors)
-            For Each err In errors
+            For Each err As String In errors
                 Log("Definition error: " & err)
             Next
             cboModel.Items.AddRange(_definitions.Cast(Of Object)().ToArray())
@@ -272,10 +272,6 @@ Namespace UI
             Handles cboPort.SelectedIndexChanged
             UpdatePortToolTip()
         End Sub
-
-        Private Const DBT_DEVICEARRIVAL As Long = &H8000L
-        Private Const DBT_DEVICEREMOVECOMPLETE As Long = &H8004L
-        Private Const DBT_DEVNODES_CHANGED As Long = &H7L
 
         Protected Overrides Sub WndProc(ByRef m As Message)
             ' Default processing runs first; only the device-change events are looked at

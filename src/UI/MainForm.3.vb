@@ -510,7 +510,7 @@ Partial Public Class MainForm
                 .Margin = New Padding(LogicalToDeviceUnits(4)),
                 .UseVisualStyleBackColor = True}
             ' Left click writes the preset, right click opens its setup.
-            AddHandler b.Click, Sub() RunPreset(index)
+            AddHandler b.Click, Async Sub() Await RunPresetAsync(index)
             AddHandler b.MouseUp, Sub(s, e) PresetMouseUp(index, e)
             _presetButtons.Add(b)
             layout.Controls.Add(b, index Mod 2, index \ 2)
@@ -522,6 +522,11 @@ Partial Public Class MainForm
         mnuOptions.DropDownItems.Insert(0, New ToolStripMenuItem("&Preset Buttons...", Nothing,
             Sub(s, e) ShowPresetConfig(0)))
         UpdatePresetButtons()
+    End Sub
+
+    Private Sub PresetMouseUp(index As Integer, e As MouseEventArgs)
+        ' A right click opens that preset's configuration.
+        If e.Button = MouseButtons.Right Then ShowPresetConfig(index)
     End Sub
 
     ''' <summary>
@@ -584,6 +589,8 @@ Partial Public Class MainForm
     ' Cue banner text for a textbox (greyed hint shown while the box is empty),
     ' sent as EM_SETCUEBANNER.
     Private Shared Sub SetCueBanner(box As TextBox, hint As String)
+        ' SendMessage lives in user32, which only Windows has.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return
         ' A message sent before the handle exists would be lost, so it is sent once the handle is
         ' created.
         If box.IsHandleCreated Then

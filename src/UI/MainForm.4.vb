@@ -241,7 +241,7 @@ Partial Public Class MainForm
             Dim answer = Await Task.Run(Function() radio.ReadId())
             ' Matching is by exact ID reply. An unknown reply still counts as success, and the
             ' selected definition is kept.
-            Dim def As RadioDefinition = _definitions.FirstOrDefault(Function(d) d.IdReply = answer)
+            Dim def As RadioDefinition = _definitions.FirstOrDefault(Function(d) d.Id = answer)
             If def Is Nothing Then
                 Log($"Radio answered ID{answer}; - no matching radio definition, keeping {_currentDefinition}.")
                 SetConnState($"Connected (ID {answer})", Color.DarkOrange)

@@ -74,7 +74,7 @@ Namespace UI
             ' Commits a cell that is still being edited so its value is part of the write.
             gridMenu.EndEdit()
             ' Checkbox states are copied here on the UI thread before the job starts.
-            _usbMidiChecked = chkSkipComm.Checked
+            _skipCommSettings = chkSkipComm.Checked
             _verify = chkVerify.Checked
 
             ' Never write read-only or skipped items; "Don't write CAT settings" excludes the
@@ -88,7 +88,7 @@ Namespace UI
             End If
 
             ' Order the CAT / serial port settings LAST, so everything else is written first.
-            Dim commWriteCount = toWrite.Count(Function(r) r.Definition.IsCommSetting)
+            Dim commWriteCount = toWrite.Where(Function(r) r.Definition.IsCommSetting).Count()
             Dim warning = $"{toWrite.Count} menu item(s) will be written to the {_currentDefinition.Model}."
             If commWriteCount > 0 Then
                 warning &= Environment.NewLine & Environment.NewLine &
@@ -100,7 +100,7 @@ Namespace UI
             If confirm AndAlso MessageBox.Show(Me, warning, what, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) <> DialogResult.OK Then Return
             ' OrderBy is a stable sort, so CAT / serial rows move to the end while every other row
             ' keeps its original order.
-            Dim summary = Await RunMenuJobAsync("Writing menu", toWrite.OrderBy(Function(r) If(r.Definition.IsCommSetting, 1, 0)).ToList(), AddressOf WriteOneRow)
+            Dim summary = Await RunMenuJobAsync("Writing menu", toWrite.OrderBy(Function(r) If(r.Definition.IsCommSetting, 1, 0)).ToList(), Function(r) WriteOneRow(r, r.Value, _verify))
             If Not summary.Cancelled AndAlso Not summary.Aborted Then
                 ' With summaryOnlyOnFailure set, a fully successful write shows no message.
                 If Not summaryOnlyOnFailure OrElse summary.Failed <> 0 Then
@@ -111,6 +111,22 @@ Namespace UI
                     MessageBox.Show(Me, msg, what, MessageBoxButtons.OK, If(summary.Failed > 0, MessageBoxIcon.Warning, MessageBoxIcon.Information))
                 End If
             End If
+        End Function
+
+        Private _skipCommSettings As Boolean
+        Private _verify As Boolean
+
+        ''' <summary>Never read-only or skipped items, no CAT / serial port items while 'Don't
+        ''' write CAT settings' is ticked, and only rows with a value.</summary>
+        Private Function CanWrite(row As MenuRow) As Boolean
+            If row.Definition.Access <> MenuAccess.ReadWrite Then Return False
+            If _skipCommSettings AndAlso row.Definition.IsCommSetting Then Return False
+            Return row.HasValue
+        End Function
+
+        ''' <summary>The row's position in the grid.</summary>
+        Private Function DisplayIndexOf(row As MenuRow) As Integer
+            Return _binding.IndexOf(row)
         End Function
 
         ' ===================================================================
@@ -135,7 +151,7 @@ Namespace UI
 
             ' This is created on the UI thread, so ApplyResult is posted back to that thread even
             ' though Report is called from the worker.
-            Dim progress = New Progress(Of RowResult)(AddressOf ApplyResult)
+            Dim progress As IProgress(Of RowResult) = New Progress(Of RowResult)(AddressOf ApplyResult)
             Dim ok = 0, fail = 0
             Try
                 ' Passing the token means a cancel before the task starts skips the loop and
@@ -148,7 +164,7 @@ Namespace UI
                                        ' These counters are only touched by the worker and are
                                        ' read after the Await, so partial totals survive a cancel
                                        ' or error.
-                                       If r.ReadOk OrElse r.WriteOk Then ok += 1 Else fail += 1
+                                       If Not r.Failed Then ok += 1 Else fail += 1
                                        ' Checking again after the row means that cancelling during
                                        ' the last row still reports the job as cancelled instead
                                        ' of completed.

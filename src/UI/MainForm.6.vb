@@ -52,6 +52,15 @@ Namespace UI
             End Try
         End Function
 
+        ''' <summary>Reads VFO-A, VFO-B, the mode code and the power.</summary>
+        Private Shared Function Poll(radio As YaesuRadio) As PollSnapshot
+            Return New PollSnapshot() With {
+                .FreqA = radio.GetFrequency(Vfo.A),
+                .FreqB = radio.GetFrequency(Vfo.B),
+                .ModeCode = radio.GetModeCode(),
+                .Power = radio.GetPower()}
+        End Function
+
         Private Async Sub btnSetFreqA_Click(sender As Object, e As EventArgs) Handles btnSetFreqA.Click
             Await SetFrequencyAsync(Vfo.A, txtFreqA.Text)
         End Sub
@@ -81,7 +90,7 @@ Namespace UI
             End If
 
             Await RunControlAsync(
-                Sub(rig) rig.SetMode(selected),
+                Sub(rig) rig.SetModeCode(selected.Code),
                 String.Format("Set mode {0}", selected.Name))
             Await PollOnceAsync(False)
         End Sub

@@ -80,7 +80,8 @@ Namespace UI
             tbl.Controls.Add(Header("Menu backup file (.xml)"), 2, 0)
             tbl.Controls.Add(Header("Radio"), 3, 0)
 
-            For i As Integer = 0 To cur.Count - 1
+            ' For Each gives each pass its own i, which the row's handlers keep.
+            For Each i In Enumerable.Range(0, cur.Count)
                 Dim row = i + 1
 
                 tbl.Controls.Add(New Label With {

@@ -12,4 +12,4 @@ if [ ${#missing[@]} -gt 0 ]; then
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${missing[@]}" >/dev/null
 fi
 gcc -shared -fPIC -o stubs/ptyioctl.so stubs/ptyioctl.c -ldl
-dotnet build stubs/FakeRadio -nologo -v q -clp:ErrorsOnly
+dotnet build tests/YaesuCatControl.Tests -nologo -v q -clp:ErrorsOnly

@@ -121,11 +121,8 @@ Partial Public Class MainForm
 
     Private Sub ApplyFilter()
         Dim term As String = txtFilter.Text.Trim()
-        Dim list = _allRows.Where(
-            Function(r) String.IsNullOrEmpty(term) OrElse
-                        r.Number.IndexOf(term, StringComparison.OrdinalIgnoreCase) >= 0 OrElse
-                        r.Group.IndexOf(term, StringComparison.OrdinalIgnoreCase) >= 0 OrElse
-                        r.Definition.Name.IndexOf(term, StringComparison.OrdinalIgnoreCase) >= 0).ToList()
+        ' MenuRow.Matches also searches the status, so 'MISMATCH' or 'Rejected' finds failed rows.
+        Dim list = _allRows.Where(Function(r) r.Matches(term)).ToList()
         ' The BindingList holds the same MenuRow objects as _allRows, so edits in a filtered view
         ' reach _allRows. An empty term shows every row.
         _binding.DataSource = New BindingList(Of MenuRow)(list)

@@ -109,6 +109,9 @@ Public Class JobTests
                            SelectModel(form, "FT-991A")
                            form.txtFilter.Text = "cat r"
                            Assert.Equal({"031", "033"}, form.gridMenu.Rows.Cast(Of DataGridViewRow)().Select(Function(r) DirectCast(r.DataBoundItem, MenuRow).Number))
+                           Row(form, "005").Status = "MISMATCH - radio has 1"
+                           form.txtFilter.Text = "mismatch"
+                           Assert.Equal("005", DirectCast(form.gridMenu.Rows.Cast(Of DataGridViewRow)().Single().DataBoundItem, MenuRow).Number)
                            form.txtFilter.Text = ""
                            Assert.Equal(153, form.gridMenu.Rows.Count)
                        End Using

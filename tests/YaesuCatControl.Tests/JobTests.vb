@@ -29,6 +29,19 @@ Public Class JobTests
         form.cboModel.SelectedItem = form.cboModel.Items.OfType(Of RadioDefinition)().First(Function(d) d.Model = model)
     End Sub
 
+    ''' <summary>Starts the stand-in radio, opens the main window from the given settings and
+    ''' connects it to the radio, then runs the test on the UI thread.</summary>
+    Private Shared Sub WithConnectedForm(model As String, settings As AppSettings, test As Action(Of MainForm))
+        Using link As New RadioLink(model)
+            OnUiThread(Sub()
+                           Using form = OpenMainForm(settings)
+                               Assert.True(Connect(form, link))
+                               test(form)
+                           End Using
+                       End Sub)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Start_LoadsTheShippedDefinitionsAndListsThePorts()
         Using link As New RadioLink()
@@ -57,18 +70,14 @@ Public Class JobTests
 
     <Fact>
     Public Sub ConnectAndDisconnect()
-        Using link As New RadioLink()
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               Assert.Equal("Connected: FT-991A", form.lblConnState.Text)
-                               Assert.Equal("14.074.000", form.lblFreqA.Text)
-                               form.btnConnect.PerformClick()
-                               Assert.Equal("Disconnected", form.lblConnState.Text)
-                               Assert.Equal("Connect", form.btnConnect.Text)
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-991A", Nothing,
+                          Sub(form)
+                              Assert.Equal("Connected: FT-991A", form.lblConnState.Text)
+                              Assert.Equal("14.074.000", form.lblFreqA.Text)
+                              form.btnConnect.PerformClick()
+                              Assert.Equal("Disconnected", form.lblConnState.Text)
+                              Assert.Equal("Connect", form.btnConnect.Text)
+                          End Sub)
     End Sub
 
     <Fact>
@@ -139,80 +148,68 @@ Public Class JobTests
 
     <Fact>
     Public Sub ReadAll_FillsEveryReadableRow()
-        Using link As New RadioLink("FT-891")
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               form.tabMain.SelectedTab = form.tabMenu
-                               Dim captions As New List(Of String)()
-                               Using AnswerDialogs(captions, DialogResult.No)
-                                   form.btnReadAll.PerformClick()
-                                   Assert.True(WaitFor(Function() captions.Count = 1))
-                               End Using
-                               Assert.Equal("Read complete", captions(0))
-                               Assert.All(Rows(form).Where(Function(r) r.Definition.Access <> MenuAccess.Skip),
-                                          Sub(r) Assert.Equal(New String("0"c, r.Definition.Digits) & "|Read", r.Value & "|" & r.Status))
-                               Assert.Null(Row(form, "1701").Value)
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-891", Nothing,
+                          Sub(form)
+                              form.tabMain.SelectedTab = form.tabMenu
+                              Dim captions As New List(Of String)()
+                              Using AnswerDialogs(captions, DialogResult.No)
+                                  form.btnReadAll.PerformClick()
+                                  Assert.True(WaitFor(Function() captions.Count = 1))
+                              End Using
+                              Assert.Equal("Read complete", captions(0))
+                              Assert.All(Rows(form).Where(Function(r) r.Definition.Access <> MenuAccess.Skip),
+                                         Sub(r) Assert.Equal(New String("0"c, r.Definition.Digits) & "|Read", r.Value & "|" & r.Status))
+                              Assert.Null(Row(form, "1701").Value)
+                          End Sub)
     End Sub
 
     <Fact>
     Public Sub WriteAll_WritesWritableRowsAndCatSettingsLast()
-        Using link As New RadioLink("FT-891")
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               form.tabMain.SelectedTab = form.tabMenu
-                               Row(form, "0506").Value = "2"
-                               Row(form, "0101").Value = "0100"
-                               Row(form, "1801").Value = "9999"
-                               Row(form, "1701").Value = "1"
-                               Dim captions As New List(Of String)()
-                               Using AnswerDialogs(captions, DialogResult.OK, DialogResult.OK, DialogResult.OK, DialogResult.OK)
-                                   form.btnWriteAll.PerformClick()
-                                   Assert.True(WaitFor(Function() captions.Count = 2))
-                                   Assert.Equal("Written + verified", Row(form, "0101").Status)
-                                   Assert.Equal("", Row(form, "0506").Status)
-                                   form.chkSkipComm.Checked = False
-                                   form.chkLogTraffic.Checked = True
-                                   form.btnWriteAll.PerformClick()
-                                   Assert.True(WaitFor(Function() captions.Count = 4))
-                               End Using
-                               Assert.Equal("Written + verified", Row(form, "0506").Status)
-                               Assert.Equal("", Row(form, "1801").Status & Row(form, "1701").Status)
-                               Dim writes = form.txtLog.Lines.Where(Function(l) l.Contains("TX  EX") AndAlso l.EndsWith(";") AndAlso l.Length > l.IndexOf("TX  EX") + 11).ToList()
-                               Assert.Equal({"EX0101", "EX0506"}, writes.Select(Function(l) l.Substring(l.IndexOf("EX"), 6)))
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-891", Nothing,
+                          Sub(form)
+                              form.tabMain.SelectedTab = form.tabMenu
+                              Row(form, "0506").Value = "2"
+                              Row(form, "0101").Value = "0100"
+                              Row(form, "1801").Value = "9999"
+                              Row(form, "1701").Value = "1"
+                              Dim captions As New List(Of String)()
+                              Using AnswerDialogs(captions, DialogResult.OK, DialogResult.OK, DialogResult.OK, DialogResult.OK)
+                                  form.btnWriteAll.PerformClick()
+                                  Assert.True(WaitFor(Function() captions.Count = 2))
+                                  Assert.Equal("Written + verified", Row(form, "0101").Status)
+                                  Assert.Equal("", Row(form, "0506").Status)
+                                  form.chkSkipComm.Checked = False
+                                  form.chkLogTraffic.Checked = True
+                                  form.btnWriteAll.PerformClick()
+                                  Assert.True(WaitFor(Function() captions.Count = 4))
+                              End Using
+                              Assert.Equal("Written + verified", Row(form, "0506").Status)
+                              Assert.Equal("", Row(form, "1801").Status & Row(form, "1701").Status)
+                              Dim writes = form.txtLog.Lines.Where(Function(l) l.Contains("TX  EX") AndAlso l.EndsWith(";") AndAlso l.Length > l.IndexOf("TX  EX") + 11).ToList()
+                              Assert.Equal({"EX0101", "EX0506"}, writes.Select(Function(l) l.Substring(l.IndexOf("EX"), 6)))
+                          End Sub)
     End Sub
 
     <Fact>
     Public Sub WriteSelected_WritesOnlyTheSelectedRowsAndFlagsMismatches()
-        Using link As New RadioLink()
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               form.tabMain.SelectedTab = form.tabMenu
-                               Row(form, "001").Value = "0200"
-                               Row(form, "002").Value = "12"
-                               Row(form, "003").Value = "0300"
-                               form.gridMenu.ClearSelection()
-                               form.gridMenu.Rows(1).Selected = True
-                               form.gridMenu.Rows(0).Selected = True
-                               Dim captions As New List(Of String)()
-                               Using AnswerDialogs(captions, DialogResult.OK, DialogResult.OK)
-                                   form.btnWriteSelected.PerformClick()
-                                   Assert.True(WaitFor(Function() captions.Count = 2))
-                               End Using
-                               Assert.Equal("Written + verified", Row(form, "001").Status)
-                               Assert.Equal("MISMATCH - radio has 0000", Row(form, "002").Status)
-                               Assert.Equal("", Row(form, "003").Status)
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-991A", Nothing,
+                          Sub(form)
+                              form.tabMain.SelectedTab = form.tabMenu
+                              Row(form, "001").Value = "0200"
+                              Row(form, "002").Value = "12"
+                              Row(form, "003").Value = "0300"
+                              form.gridMenu.ClearSelection()
+                              form.gridMenu.Rows(1).Selected = True
+                              form.gridMenu.Rows(0).Selected = True
+                              Dim captions As New List(Of String)()
+                              Using AnswerDialogs(captions, DialogResult.OK, DialogResult.OK)
+                                  form.btnWriteSelected.PerformClick()
+                                  Assert.True(WaitFor(Function() captions.Count = 2))
+                              End Using
+                              Assert.Equal("Written + verified", Row(form, "001").Status)
+                              Assert.Equal("MISMATCH - radio has 0000", Row(form, "002").Status)
+                              Assert.Equal("", Row(form, "003").Status)
+                          End Sub)
     End Sub
 
     <Fact>
@@ -242,85 +239,69 @@ Public Class JobTests
 
     <Fact>
     Public Sub ReadNowAndPolling_ShowTheRadioState()
-        Using link As New RadioLink()
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               form.lblFreqB.Text = ""
-                               form.btnReadNow.PerformClick()
-                               Assert.True(WaitFor(Function() form.lblFreqB.Text = "7.074.000"))
-                               Assert.Equal("14.074.000 LSB 100 W", $"{form.lblFreqA.Text} {form.lblMode.Text} {form.lblPower.Text}")
-                               form.nudPollMs.Value = 200
-                               form.chkPoll.Checked = True
-                               form.lblFreqA.Text = ""
-                               Assert.True(WaitFor(Function() form.lblFreqA.Text = "14.074.000"))
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-991A", Nothing,
+                          Sub(form)
+                              form.lblFreqB.Text = ""
+                              form.btnReadNow.PerformClick()
+                              Assert.True(WaitFor(Function() form.lblFreqB.Text = "7.074.000"))
+                              Assert.Equal("14.074.000 LSB 100 W", $"{form.lblFreqA.Text} {form.lblMode.Text} {form.lblPower.Text}")
+                              form.nudPollMs.Value = 200
+                              form.chkPoll.Checked = True
+                              form.lblFreqA.Text = ""
+                              Assert.True(WaitFor(Function() form.lblFreqA.Text = "14.074.000"))
+                          End Sub)
     End Sub
 
     <Fact>
     Public Sub SetVfoModeAndPower_ChangeWhatTheNextReadShows()
-        Using link As New RadioLink()
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               form.txtFreqA.Text = "7.1"
-                               form.btnSetFreqA.PerformClick()
-                               Assert.True(WaitFor(Function() form.lblFreqA.Text = "7.100.000"))
-                               form.txtFreqB.Text = "145500000"
-                               form.btnSetFreqB.PerformClick()
-                               Assert.True(WaitFor(Function() form.lblFreqB.Text = "145.500.000"))
-                               form.cboMode.SelectedItem = form.cboMode.Items.Cast(Of ModeDefinition)().First(Function(m) m.Name = "CW-U")
-                               form.btnSetMode.PerformClick()
-                               Assert.True(WaitFor(Function() form.lblMode.Text = "CW-U"))
-                               form.nudPower.Value = 35
-                               form.btnSetPower.PerformClick()
-                               Assert.True(WaitFor(Function() form.lblPower.Text = "35 W"))
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-991A", Nothing,
+                          Sub(form)
+                              form.txtFreqA.Text = "7.1"
+                              form.btnSetFreqA.PerformClick()
+                              Assert.True(WaitFor(Function() form.lblFreqA.Text = "7.100.000"))
+                              form.txtFreqB.Text = "145500000"
+                              form.btnSetFreqB.PerformClick()
+                              Assert.True(WaitFor(Function() form.lblFreqB.Text = "145.500.000"))
+                              form.cboMode.SelectedItem = form.cboMode.Items.Cast(Of ModeDefinition)().First(Function(m) m.Name = "CW-U")
+                              form.btnSetMode.PerformClick()
+                              Assert.True(WaitFor(Function() form.lblMode.Text = "CW-U"))
+                              form.nudPower.Value = 35
+                              form.btnSetPower.PerformClick()
+                              Assert.True(WaitFor(Function() form.lblPower.Text = "35 W"))
+                          End Sub)
     End Sub
 
     <Fact>
     Public Sub RawCommand_WithAndWithoutReply()
-        Using link As New RadioLink()
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               form.txtRaw.Text = "FA"
-                               form.btnSendRaw.PerformClick()
-                               Assert.True(WaitFor(Function() form.txtLog.Text.Contains("FA  ->  FA014074000;")))
-                               form.txtRaw.Text = "ZZ;"
-                               form.btnSendRaw.PerformClick()
-                               Assert.True(WaitFor(Function() form.txtLog.Text.Contains("ZZ;  ->  ?;  (rejected by radio)")))
-                               form.chkExpectReply.Checked = False
-                               form.txtRaw.Text = "FB014000000;"
-                               form.btnSendRaw.PerformClick()
-                               Assert.True(WaitFor(Function() form.txtLog.Text.Contains("Sent FB014000000;")))
-                               form.btnReadNow.PerformClick()
-                               Assert.True(WaitFor(Function() form.lblFreqB.Text = "14.000.000"))
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-991A", Nothing,
+                          Sub(form)
+                              form.txtRaw.Text = "FA"
+                              form.btnSendRaw.PerformClick()
+                              Assert.True(WaitFor(Function() form.txtLog.Text.Contains("FA  ->  FA014074000;")))
+                              form.txtRaw.Text = "ZZ;"
+                              form.btnSendRaw.PerformClick()
+                              Assert.True(WaitFor(Function() form.txtLog.Text.Contains("ZZ;  ->  ?;  (rejected by radio)")))
+                              form.chkExpectReply.Checked = False
+                              form.txtRaw.Text = "FB014000000;"
+                              form.btnSendRaw.PerformClick()
+                              Assert.True(WaitFor(Function() form.txtLog.Text.Contains("Sent FB014000000;")))
+                              form.btnReadNow.PerformClick()
+                              Assert.True(WaitFor(Function() form.lblFreqB.Text = "14.000.000"))
+                          End Sub)
     End Sub
 
     <Fact>
     Public Sub TrafficLog_ShowsCommandsAndAnswersOnlyWhenTicked()
-        Using link As New RadioLink()
-            OnUiThread(Sub()
-                           Using form = OpenMainForm()
-                               Assert.True(Connect(form, link))
-                               Assert.DoesNotContain("TX  ", form.txtLog.Text)
-                               form.chkLogTraffic.Checked = True
-                               form.btnReadNow.PerformClick()
-                               Assert.True(WaitFor(Function() form.txtLog.Text.Contains("RX  PC100;")))
-                               Assert.Contains("TX  FA;", form.txtLog.Text)
-                               form.btnClearLog.PerformClick()
-                               Assert.Equal("", form.txtLog.Text)
-                           End Using
-                       End Sub)
-        End Using
+        WithConnectedForm("FT-991A", Nothing,
+                          Sub(form)
+                              Assert.DoesNotContain("TX  ", form.txtLog.Text)
+                              form.chkLogTraffic.Checked = True
+                              form.btnReadNow.PerformClick()
+                              Assert.True(WaitFor(Function() form.txtLog.Text.Contains("RX  PC100;")))
+                              Assert.Contains("TX  FA;", form.txtLog.Text)
+                              form.btnClearLog.PerformClick()
+                              Assert.Equal("", form.txtLog.Text)
+                          End Sub)
     End Sub
 
     <Fact>
@@ -342,21 +323,17 @@ Public Class JobTests
                            Assert.False(dlg.Presets(1).IsAssigned)
                        End Using
                    End Sub)
-        Using link As New RadioLink()
-            Dim settings As New AppSettings() With {.ConfirmPresetWrite = False}
-            settings.EnsurePresets()
-            settings.Presets(0) = New PresetButton() With {.Label = "Contest", .FilePath = path}
-            OnUiThread(Sub()
-                           Using form = OpenMainForm(settings)
-                               Dim button = form.Controls.Find("btnPreset1", True).Single()
-                               Assert.Equal("Contest", button.Text)
-                               Assert.True(Connect(form, link))
-                               DirectCast(button, Button).PerformClick()
-                               Assert.True(WaitFor(Function() Rows(form).Any() AndAlso Row(form, "001").Status = "Written + verified"))
-                               Assert.Equal("0300", Row(form, "001").Value)
-                           End Using
-                       End Sub)
-        End Using
+        Dim settings As New AppSettings() With {.ConfirmPresetWrite = False}
+        settings.EnsurePresets()
+        settings.Presets(0) = New PresetButton() With {.Label = "Contest", .FilePath = path}
+        WithConnectedForm("FT-991A", settings,
+                          Sub(form)
+                              Dim button = DirectCast(form.Controls.Find("btnPreset1", True).Single(), Button)
+                              Assert.Equal("Contest", button.Text)
+                              button.PerformClick()
+                              Assert.True(WaitFor(Function() Rows(form).Any() AndAlso Row(form, "001").Status = "Written + verified"))
+                              Assert.Equal("0300", Row(form, "001").Value)
+                          End Sub)
     End Sub
 
     Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)

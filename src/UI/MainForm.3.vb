@@ -125,6 +125,9 @@ Partial Public Class MainForm
         Dim list = _allRows.Where(Function(r) r.Matches(term)).ToList()
         ' The BindingList holds the same MenuRow objects as _allRows, so edits in a filtered view
         ' reach _allRows. An empty term shows every row.
+        ' The binding keeps its position across a new list, and Mono's grid then moves to that
+        ' row of the new, maybe shorter list and throws; starting at the first row avoids it.
+        _binding.Position = 0
         _binding.DataSource = New BindingList(Of MenuRow)(list)
         UpdateSummary()
     End Sub

@@ -116,6 +116,8 @@ Public Class JobTests
         OnUiThread(Sub()
                        Using form = OpenMainForm()
                            SelectModel(form, "FT-991A")
+                           form.tabMain.SelectedTab = form.tabMenu
+                           form.gridMenu.CurrentCell = form.gridMenu.Rows(99).Cells(0)
                            form.txtFilter.Text = "cat r"
                            Assert.Equal({"031", "033"}, form.gridMenu.Rows.Cast(Of DataGridViewRow)().Select(Function(r) DirectCast(r.DataBoundItem, MenuRow).Number))
                            Row(form, "005").Status = "MISMATCH - radio has 1"

@@ -160,6 +160,8 @@ Namespace UI
                                    For Each row In rows
                                        token.ThrowIfCancellationRequested()
                                        Dim r = work(row)
+                                       r.Index = rows.IndexOf(row) + 1
+                                       r.Total = rows.Count
                                        progress.Report(r)
                                        ' These counters are only touched by the worker and are
                                        ' read after the Await, so partial totals survive a cancel

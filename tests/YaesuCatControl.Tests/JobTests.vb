@@ -154,11 +154,15 @@ Public Class JobTests
                           Sub(form)
                               form.tabMain.SelectedTab = form.tabMenu
                               Dim captions As New List(Of String)()
+                              Dim counts As New List(Of String)()
+                              AddHandler form.lblStatus.TextChanged, Sub() If form.lblStatus.Text.Contains(" / ") Then counts.Add(form.lblStatus.Text)
                               Using AnswerDialogs(captions, DialogResult.No)
                                   form.btnReadAll.PerformClick()
                                   Assert.True(WaitFor(Function() captions.Count = 1))
                               End Using
                               Assert.Equal("Read complete", captions(0))
+                              Assert.StartsWith("1 / 155 ", counts.First())
+                              Assert.StartsWith("155 / 155 ", counts.Last())
                               Assert.All(Rows(form).Where(Function(r) r.Definition.Access <> MenuAccess.Skip),
                                          Sub(r) Assert.Equal(New String("0"c, r.Definition.Digits) & "|Read", r.Value & "|" & r.Status))
                               Assert.Null(Row(form, "1701").Value)

@@ -516,6 +516,9 @@ Partial Public Class MainForm
             layout.Controls.Add(b, index Mod 2, index \ 2)
         Next
         grpPresets.Controls.Add(layout)
+        ' Mono sizes an auto-size group from its docked table's current bounds, not its preferred
+        ' size, so the group is given room for both columns.
+        grpPresets.MinimumSize = layout.PreferredSize + grpPresets.Size - grpPresets.DisplayRectangle.Size
         ' Right of the VFO A frequency controls.
         grpPresets.Location = New Point(btnSetFreqA.Right + LogicalToDeviceUnits(30), lblFreqA.Top)
         tabPanel.Controls.Add(grpPresets)

@@ -334,6 +334,9 @@ Public Class JobTests
         settings.Presets(0) = New PresetButton() With {.Label = "Contest", .FilePath = path}
         WithConnectedForm("FT-991A", settings,
                           Sub(form)
+                              Dim group = form.Controls.Find("grpPresets", True).Single()
+                              Assert.All(Enumerable.Range(1, 6).Select(Function(i) form.Controls.Find($"btnPreset{i}", True).Single()),
+                                         Sub(b) Assert.InRange(b.Parent.Left + b.Right, 0, group.DisplayRectangle.Right))
                               Dim button = DirectCast(form.Controls.Find("btnPreset1", True).Single(), Button)
                               Assert.Equal("Contest", button.Text)
                               button.PerformClick()

@@ -652,9 +652,13 @@ Partial Public Class MainForm
             Return
         End If
         Try
-            ' Shell execute opens the file with its associated program, normally the default
-            ' browser.
-            Process.Start(New ProcessStartInfo(guide) With {.UseShellExecute = True})
+            ' On Windows, shell execute opens the file with its associated program, normally the
+            ' default browser. Elsewhere the desktop's opener, xdg-open, hands it to the browser.
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                Process.Start(New ProcessStartInfo(guide) With {.UseShellExecute = True})
+            Else
+                Process.Start("xdg-open", $"""{guide}""")
+            End If
         Catch ex As Exception
             ShowError("Could not open the user guide", ex)
         End Try

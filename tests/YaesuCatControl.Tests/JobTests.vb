@@ -345,6 +345,34 @@ Public Class JobTests
                           End Sub)
     End Sub
 
+    <Fact>
+    Public Sub UserGuide_IsHandedToTheDesktopOpener()
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        Dim opened = IO.Path.Combine(folder, "opened")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(IO.Path.Combine(folder, "xdg-open"), $"#!/bin/sh{vbLf}echo ""$1"" > ""{opened}""{vbLf}")
+        Process.Start("chmod", "+x " & IO.Path.Combine(folder, "xdg-open")).WaitForExit()
+        Dim searchPath = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", folder & ":" & searchPath)
+        Try
+            OnUiThread(Sub()
+                           Using form = OpenMainForm()
+                               Dim help = form.mnuMain.Items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = "&Help")
+                               Dim captions As New List(Of String)()
+                               Using AnswerDialogs(captions)
+                                   help.DropDownItems.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = "&User Guide").PerformClick()
+                                   Assert.True(WaitFor(Function() File.Exists(opened) AndAlso File.ReadAllText(opened).EndsWith(vbLf), 5), String.Join(", ", captions))
+                               End Using
+                           End Using
+                       End Sub)
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+        Dim guide = IO.Path.Combine(AppContext.BaseDirectory, "Docs", "UserGuide.html")
+        Assert.Equal(guide & vbLf, File.ReadAllText(opened))
+        Assert.True(File.Exists(guide))
+    End Sub
+
     Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function

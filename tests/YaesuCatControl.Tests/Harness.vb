@@ -28,6 +28,7 @@ Public NotInheritable Class RadioLink
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If _socat.HasExited Then Return
         Process.Start("kill", _socat.Id.ToString()).WaitForExit()
         _socat.WaitForExit(5000)
     End Sub

@@ -373,6 +373,49 @@ Public Class JobTests
         Assert.True(File.Exists(guide))
     End Sub
 
+    <Fact>
+    Public Sub CancelAndCloseDuringRead_StopTheTransfer()
+        WithConnectedForm("FT-991A", Nothing,
+                          Sub(form)
+                              form.tabMain.SelectedTab = form.tabMenu
+                              Dim captions As New List(Of String)()
+                              Using AnswerDialogs(captions, DialogResult.OK, DialogResult.OK)
+                                  form.btnReadAll.PerformClick()
+                                  Assert.True(WaitFor(Function() Row(form, "005").Status = "Read"))
+                                  form.btnCancel.PerformClick()
+                                  Assert.True(Idle(form))
+                                  Assert.Contains("Reading menu cancelled by user.", form.txtLog.Text)
+                                  Assert.Equal("", Row(form, "150").Status)
+                                  Assert.Empty(captions)
+                                  form.btnReadAll.PerformClick()
+                                  Assert.True(WaitFor(Function() Row(form, "005").Status = "Read"))
+                                  form.Close()
+                                  Assert.Equal({"Yaesu CAT Control", "Yaesu CAT Control"}, captions)
+                                  Assert.False(form.IsDisposed)
+                                  Assert.True(Idle(form))
+                                  Assert.Equal("", Row(form, "150").Status)
+                                  form.Close()
+                              End Using
+                              Assert.True(form.IsDisposed)
+                              Assert.True(File.Exists(AppSettings.FilePath))
+                          End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PortVanishes_DisconnectsTheRadio()
+        Using link As New RadioLink()
+            OnUiThread(Sub()
+                           Using form = OpenMainForm()
+                               Assert.True(Connect(form, link))
+                               link.Dispose()
+                               CallPrivate(form, "WndProc", Message.Create(form.Handle, &H219, New IntPtr(&H8004), IntPtr.Zero))
+                               Assert.True(WaitFor(Function() form.lblConnState.Text = "Radio disconnected (USB)", 5))
+                               Assert.Contains("COM port(s) removed: " & link.PortName, form.txtLog.Text)
+                           End Using
+                       End Sub)
+        End Using
+    End Sub
+
     Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function

@@ -160,7 +160,7 @@ Namespace UI
                                    For Each row In rows
                                        token.ThrowIfCancellationRequested()
                                        Dim r = work(row)
-                                       r.Index = rows.IndexOf(row) + 1
+                                       r.Index = ok + fail + 1
                                        r.Total = rows.Count
                                        progress.Report(r)
                                        ' These counters are only touched by the worker and are

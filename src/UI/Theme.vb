@@ -448,6 +448,9 @@ Public NotInheritable Class Theme
         ' Only one type case ever applies to a control, so Button and ComboBox can share the
         ' FlatStyle field.
         _snapshots(c) = snap
+        ' Dropping the entry on dispose keeps the dictionary from holding the controls of closed
+        ' dialogs.
+        AddHandler c.Disposed, Sub(s, e) _snapshots.Remove(c)
     End Sub
 
     Private Shared Sub CaptureItems(items As ToolStripItemCollection)
@@ -672,7 +675,10 @@ Public NotInheritable Class Theme
         ' HashSet.Add returns False for a tab control already hooked, so DrawTab is attached once.
         ' After a restore, DrawMode goes back to its original value and DrawItem is no longer used
         ' for drawing.
-        If _hookedTabs.Add(tabs) Then AddHandler tabs.DrawItem, AddressOf DrawTab
+        If _hookedTabs.Add(tabs) Then
+            AddHandler tabs.DrawItem, AddressOf DrawTab
+            AddHandler tabs.Disposed, Sub(s, e) _hookedTabs.Remove(tabs)
+        End If
     End Sub
 
     Private Shared Sub DrawTab(sender As Object, e As DrawItemEventArgs)

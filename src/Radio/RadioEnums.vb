@@ -1,7 +1,5 @@
 Option Strict On
 
-Imports YaesuCatControl.Radio
-
 Namespace Radio
 Public Enum Vfo
     A

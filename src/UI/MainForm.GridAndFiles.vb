@@ -2,7 +2,6 @@ Option Strict On
 Imports System.ComponentModel
 Imports YaesuCatControl.Backup
 Imports YaesuCatControl.Cat
-Imports YaesuCatControl.Menu
 Imports YaesuCatControl.Radio
 
 Namespace UI

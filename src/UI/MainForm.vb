@@ -2,10 +2,7 @@ Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports YaesuCatControl.Cat
-Imports YaesuCatControl.Configuration
-Imports YaesuCatControl.Menu
 Imports YaesuCatControl.Radio
-Imports YaesuCatControl.Utilities
 
 Namespace UI
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>

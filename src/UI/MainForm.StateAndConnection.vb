@@ -43,8 +43,8 @@ Partial Public Class MainForm
             })
         Next
         mnuTheme.DropDownItems.Add(New ToolStripSeparator())
-        mnuTheme.DropDownItems.Add(New ToolStripMenuItem("Windows Default", Nothing, AddressOf ThemeMenuItem_Click) With {
-            .Tag = "Windows Default"
+        mnuTheme.DropDownItems.Add(New ToolStripMenuItem(Theme.WindowsDefaultName, Nothing, AddressOf ThemeMenuItem_Click) With {
+            .Tag = Theme.WindowsDefaultName
         })
     End Sub
 
@@ -59,15 +59,15 @@ Partial Public Class MainForm
         ' Any name other than "Windows Default" is looked up. An unknown name falls back to "Slate
         ' Gray", and if that is also absent the palette stays Nothing, which means Windows
         ' Default.
-        If Not String.Equals(name, "Windows Default", StringComparison.OrdinalIgnoreCase) Then
+        If Not String.Equals(name, Theme.WindowsDefaultName, StringComparison.OrdinalIgnoreCase) Then
             palette = Theme.FindPalette(name)
-            If palette Is Nothing Then palette = Theme.FindPalette("Slate Gray")
+            If palette Is Nothing Then palette = Theme.FindPalette(Theme.DefaultThemeName)
         End If
 
         Theme.Apply(Me, palette)
 
         ' The stored name is the one actually applied, so it always matches a menu item's Tag.
-        Dim canonicalName = If(palette Is Nothing, "Windows Default", palette.Name)
+        Dim canonicalName = If(palette Is Nothing, Theme.WindowsDefaultName, palette.Name)
         _settings.ThemeName = canonicalName
 
         For Each item In mnuTheme.DropDownItems.OfType(Of ToolStripMenuItem)()

@@ -24,9 +24,9 @@ Partial Public Class MainForm
             .PortName = SelectedPortName(),
             .BaudRate = baud,
             .DataBits = CInt(cboDataBits.SelectedItem),
-            .Parity = CType(CInt(cboParity.SelectedItem), IO.Ports.Parity),
-            .StopBits = CType(CInt(cboStopBits.SelectedItem), IO.Ports.StopBits),
-            .Handshake = CType(CInt(cboHandshake.SelectedItem), IO.Ports.Handshake),
+            .Parity = CType(cboParity.SelectedItem, IO.Ports.Parity),
+            .StopBits = CType(cboStopBits.SelectedItem, IO.Ports.StopBits),
+            .Handshake = CType(cboHandshake.SelectedItem, IO.Ports.Handshake),
             .DtrEnable = chkDtr.Checked,
             .RtsEnable = chkRts.Checked,
             .TimeoutMs = CInt(nudTimeout.Value),
@@ -103,7 +103,7 @@ Partial Public Class MainForm
 
         cboMode.Items.Clear()
         ' Filled per model because each definition lists its own modes.
-        cboMode.Items.AddRange(CType(def.Modes.Cast(Of Object)().ToArray(), Object()))
+        cboMode.Items.AddRange(def.Modes.Cast(Of Object)().ToArray())
 
         ' Power selector limits per model.
         ApplyPowerRange(def)

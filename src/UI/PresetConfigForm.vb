@@ -216,8 +216,8 @@ Namespace UI
                 ' the label box is focused.
                 ActiveControl =
                     If(String.IsNullOrEmpty(_files(_focusIndex).Text),
-                       CType(_files(_focusIndex), Control),
-                       CType(_labels(_focusIndex), Control))
+                       _files(_focusIndex),
+                       _labels(_focusIndex))
             End If
         End Sub
 

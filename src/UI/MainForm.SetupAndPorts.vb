@@ -8,10 +8,6 @@ Namespace UI
     Partial Public Class MainForm
         Inherits System.Windows.Forms.Form
 
-#Region "Controls"
-
-#End Region
-
 #Region "State"
 
         Private ReadOnly _cat As New CatPort()

@@ -11,16 +11,16 @@ Public Class MenuRow
 
     Private _value As String
     Private _status As String = ""
-    Private _Definition As MenuItemDefinition
+    Private _definition As MenuItemDefinition
 
     Public Sub New(definition As MenuItemDefinition)
-        _Definition = definition
+        _definition = definition
     End Sub
 
     <Browsable(False)>
     Public ReadOnly Property Definition As MenuItemDefinition
         Get
-            Return _Definition
+            Return _definition
         End Get
     End Property
 

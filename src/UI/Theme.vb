@@ -8,11 +8,11 @@ Public NotInheritable Class Theme
     Public Const DefaultThemeName As String = "Slate Gray"
 
 
-    Private Shared _Palettes As IReadOnlyList(Of ThemePalette) = CreatePalettes()
+    Private Shared _palettes As IReadOnlyList(Of ThemePalette) = CreatePalettes()
 
     Public Shared ReadOnly Property Palettes As IReadOnlyList(Of ThemePalette)
         Get
-            Return _Palettes
+            Return _palettes
         End Get
     End Property
 

@@ -11,7 +11,7 @@ Partial Public Class MainForm
 #Region "Connection"
 
     ''' <summary>
-    ''' Serial settings as chosen in the Serial menu.
+    ''' Serial settings as chosen in the Connection group.
     ''' </summary>
     Private Function SerialSettingsFromUi() As SerialSettings
         Dim baud As Integer

@@ -319,17 +319,17 @@ Namespace UI
         ''' <summary>The form and panel background.</summary>
         Public Property FormBack As Color
 
-        '' <summary>Backgound of secondary panels.</summary>
+        ''' <summary>Background of secondary panels.</summary>
         Public Property PanelBack As Color
 
-        ''' <summary>Back ground of input controls (textbox, gridview)</summary>
+        ''' <summary>Background of input controls (text boxes, grid cells).</summary>
         Public Property InputBack As Color
 
         ''' <summary>Background of alternating rows</summary>
         Public Property GridAltBack As Color
 
-        ''' <summary>Back round of the button faces (an average of the Top/Bottom
-        ''' colours </summary>
+        ''' <summary>Background of the button faces (an average of the Top/Bottom
+        ''' colours).</summary>
         Public ReadOnly Property ButtonBack As Color
             Get
                 ' This value has no setter of its own. Change ButtonTop or ButtonBottom to move
@@ -341,7 +341,7 @@ Namespace UI
         ''' <summary>Color of gridline</summary>
         Public Property GridLines As Color
 
-        ''' <summary>Background colour of the column headers in the log viewers.</summary>
+        ''' <summary>Background colour of the grid's column headers and the selected tab.</summary>
         Public Property HeaderBack As Color
         Public Property HeaderText As Color
 
@@ -351,12 +351,12 @@ Namespace UI
         ''' <summary>Bottom half of a button face.</summary>
         Public Property ButtonBottom As Color
 
-        ''' <summary>Buttonn outline, normal control outline</summary>
+        ''' <summary>Button outline, normal control outline.</summary>
         Public Property ButtonBorder As Color
 
-        ''' <summary>Highlight on the raised edge of the preset buttons.</summary>
+        ''' <summary>Highlight on the raised edge of the buttons.</summary>
         Public Property BevelLight As Color
-        ''' <summary>Shadow on the lower edge of the preset buttons.</summary>
+        ''' <summary>Shadow on the lower edge of the buttons.</summary>
         Public Property BevelDark As Color
 
         ''' <summary>Body text colour </summary>
@@ -365,7 +365,7 @@ Namespace UI
         ''' <summary>The GroupBox label text.</summary>
         Public Property GroupText As Color
 
-        ''' <summary>Background of a selected grid row / tab.</summary>
+        ''' <summary>Background of a selected grid row or menu item.</summary>
         Public Property Selection As Color
 
         ''' <summary>Background of message log viewer.</summary>

@@ -499,7 +499,7 @@ Partial Public Class MainForm
             .AutoSizeMode = AutoSizeMode.GrowAndShrink,
             .Dock = DockStyle.Fill}
         ' Buttons are filled row by row: index 3 goes to column 1, row 1.
-        For i = 0 To 5
+        For i = 0 To AppSettings.PresetCount - 1
             ' A fresh copy per pass, so each handler keeps its own index instead of the shared
             ' loop variable.
             Dim index As Integer = i

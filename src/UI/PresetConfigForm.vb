@@ -15,7 +15,7 @@ Namespace UI
 
         Private ReadOnly _labels As New List(Of TextBox)
         Private ReadOnly _files As New List(Of TextBox)
-        Private ReadOnly _radios As New List(Of Label)
+        Private ReadOnly _radioLabels As New List(Of Label)
         Private ReadOnly _chkConfirm As New CheckBox
         Private ReadOnly _initialFolder As String
         Private ReadOnly _focusIndex As Integer
@@ -72,7 +72,7 @@ Namespace UI
             }
             ' There are six auto-sized columns: number, label, file, radio, Browse and Clear. Only
             ' the first four get headers.
-            For i As Integer = 0 To 5
+            For i As Integer = 0 To tbl.ColumnCount - 1
                 tbl.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
             Next
             tbl.Controls.Add(Header("#"), 0, 0)
@@ -112,14 +112,14 @@ Namespace UI
                 _files.Add(file)
                 tbl.Controls.Add(file, 2, row)
 
-                Dim rlbl As New Label With {
+                Dim radioLabel As New Label With {
                     .AutoSize = True,
                     .Anchor = AnchorStyles.Left,
                     .Margin = New Padding(6, 8, 6, 3),
                     .ForeColor = Color.DimGray
                 }
-                _radios.Add(rlbl)
-                tbl.Controls.Add(rlbl, 3, row)
+                _radioLabels.Add(radioLabel)
+                tbl.Controls.Add(radioLabel, 3, row)
 
                 Dim btnBrowse As New Button With {.Text = "Browse...", .AutoSize = True}
                 AddHandler btnBrowse.Click, Sub(s, e) BrowseFor(i)
@@ -198,7 +198,7 @@ Namespace UI
                 Sub(s, e) buttons.MinimumSize = New Size(tbl.Width, 0)
 
             ' This runs only after every row exists, because UpdateRadioLabel indexes _files and
-            ' _radios by row.
+            ' _radioLabels by row.
             For i As Integer = 0 To cur.Count - 1
                 UpdateRadioLabel(i)
             Next
@@ -266,7 +266,7 @@ Namespace UI
         ''' <summary>Show which radio type the selected file's menu is for.</summary>
         Private Sub UpdateRadioLabel(index As Integer)
             Dim path = _files(index).Text.Trim
-            Dim lbl = _radios(index)
+            Dim lbl = _radioLabels(index)
 
             ' A blank or whitespace-only path counts as unassigned.
             If path.Length = 0 Then

@@ -74,8 +74,9 @@ Partial Public Class MainForm
     Private _logTraffic As Boolean
     Private _powerSliderInitialized As Boolean
     ''' <summary>
-    ''' This field and the ones below are not WithEvents, so a Handles clause cannot name them. Any
-    ''' handler, such as the port-scan timer's Tick, must be attached with AddHandler.
+    ''' This field, like the port-scan timer and the grid columns, is not WithEvents, so a Handles
+    ''' clause cannot name it. Any handler, such as the port-scan timer's Tick, must be attached
+    ''' with AddHandler.
     ''' </summary>
     Private grpPresets As GroupBox
 

@@ -500,7 +500,11 @@ Public NotInheritable Class Theme
                 With DirectCast(c, TabControl)
                     .DrawMode = s.TabDrawMode
                     .SizeMode = s.TabSizeMode
-                    .ItemSize = s.TabItemSize
+                    ' Mono reports an empty item size before the handle exists, and takes an empty
+                    ' size as tabs of no height, so there the themed size is kept instead.
+                    If Not s.TabItemSize.IsEmpty OrElse Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                        .ItemSize = s.TabItemSize
+                    End If
                 End With
             Case TypeOf c Is TextBox
                 DirectCast(c, TextBox).BorderStyle = s.TextBoxBorder

@@ -432,6 +432,7 @@ Public Class JobTests
                            form.mnuTheme.DropDownItems.OfType(Of ToolStripMenuItem)().First(Function(i) i.Text = "Windows Default").PerformClick()
                            Assert.Null(Theme.Current)
                            Assert.Equal(SystemColors.Control, form.BackColor)
+                           Assert.True(form.tabMain.GetTabRect(0).Height > 0, "The tabs lost their height.")
                        End Using
                    End Sub)
     End Sub
